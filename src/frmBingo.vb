@@ -3,7 +3,7 @@ Public Class frmBingo
 
     Private objectParameter As clsObjectParameter
     Friend randomNumber As clsRandomNumber
-    Friend log As clsLog
+    Private log As clsLog
     Friend historyList As clsNumberList
     '抽選済みの数値(盤面の色付け用)
     Private drawnList As New ArrayList
