@@ -223,6 +223,7 @@ Public Class clsNumberObject
                      Color.FromArgb(alpha * 2.55, thinColor), _
                      Color.FromArgb(alpha * 2.55, color2))
         g.FillEllipse(gradationBrush, x, y, side, side)
+        gradationBrush.Dispose()
 
         '描画する文字列,フォント,書式を指定する
         Dim fontName As String = "Plantagenet Cherokee"
@@ -235,8 +236,13 @@ Public Class clsNumberObject
         g.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
         ' The font sizes are 20% and 50% of side, so side must be at least 3 or the label font
         ' size rounds to 0 and Font throws.
-        g.DrawString(Me.bingoString, New Font(fontName, CInt(side * 0.2), FontStyle.Bold), Me.stringColor, x + side / 2, y + side / 5.5, sf)
-        g.DrawString(Me.numberString, New Font(fontName, CInt(side * 0.5), FontStyle.Bold), Me.stringColor, x + side / 2, y + side / 1.7, sf)
+        Dim bingoFont As New Font(fontName, CInt(side * 0.2), FontStyle.Bold)
+        Dim numberFont As New Font(fontName, CInt(side * 0.5), FontStyle.Bold)
+        g.DrawString(Me.bingoString, bingoFont, Me.stringColor, x + side / 2, y + side / 5.5, sf)
+        g.DrawString(Me.numberString, numberFont, Me.stringColor, x + side / 2, y + side / 1.7, sf)
+        bingoFont.Dispose()
+        numberFont.Dispose()
+        sf.Dispose()
 
         g.Dispose()
 

@@ -28,6 +28,7 @@ Public Class clsStringObject
         ' Both gradient ends use one colour, so the fill is flat.
         Dim overlayGradBrush As New LinearGradientBrush(New Point(x, y), New Point(x + side, y + side), Me.objectBackColor, Me.objectBackColor)
         overlayGraphics.FillEllipse(overlayGradBrush, x, y, side, side)
+        overlayGradBrush.Dispose()
 
         Dim fontName As String = "HG創英角ﾎﾟｯﾌﾟ体"
 
@@ -39,7 +40,10 @@ Public Class clsStringObject
         overlayGraphics.TextRenderingHint = TextRenderingHint.AntiAlias
         ' Font size is half the side (side 100 gives 50), and the text centre sits at y+side/1.7
         ' (58.8), below the circle's middle.
-        overlayGraphics.DrawString(StrConv(Me.objectString, VbStrConv.Wide), New Font(fontName, CInt(Me.side * 0.5), FontStyle.Bold), Me.stringColor, Me.x + Me.side / 2, Me.y + Me.side / 1.7, sf)
+        Dim stringFont As Font = New Font(fontName, CInt(Me.side * 0.5), FontStyle.Bold)
+        overlayGraphics.DrawString(StrConv(Me.objectString, VbStrConv.Wide), stringFont, Me.stringColor, Me.x + Me.side / 2, Me.y + Me.side / 1.7, sf)
+        stringFont.Dispose()
+        sf.Dispose()
 
         overlayGraphics.Dispose()
         ' The caller owns the bitmap and must dispose it.

@@ -92,9 +92,10 @@ Public Class frmBingo
                     drawObject(g, New clsNumberObject(.historyStartPosition.X + index * .historyObjectSize, .historyStartPosition.Y, .historyObjectSize, historyList.value(index), maxAlpha, True).getNumberPicture())
                 Next
                 .calcObjectGameInfoStringParameter()
-                Dim sf As New StringFormat()
-                sf.Alignment = StringAlignment.Center
-                g.DrawString(randomNumber.nowCounter & " / " & randomNumber.maxNumber, New Font("Plantagenet Cherokee", 20 * .minRatio, FontStyle.Bold), Brushes.Black, .gameInformationStringObjectPosition, sf)
+                Using sf As New StringFormat(), infoFont As New Font("Plantagenet Cherokee", 20 * .minRatio, FontStyle.Bold)
+                    sf.Alignment = StringAlignment.Center
+                    g.DrawString(randomNumber.nowCounter & " / " & randomNumber.maxNumber, infoFont, Brushes.Black, .gameInformationStringObjectPosition, sf)
+                End Using
             End With
         End Using
         Dim oldPicture As Image = picBingo.BackgroundImage
