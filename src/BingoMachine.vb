@@ -113,19 +113,19 @@ Public Class clsFPS
 
 End Class
 Public Class clsLog
-    Private fileName, ex, logFileName As String
+    Private fileName, extension, logFileName As String
     Private bingoList As ArrayList
 
     Public Sub New()
         fileName = "Bingo"
-        ex = ".log"
+        extension = ".log"
         bingoList = New ArrayList
         ' The name has one-second resolution, so two instances created in the same second append
         ' to the same file.
-        logFileName = fileName & "_" & Date.Now.ToString("yyyyMMddHHmmss") & ex
+        logFileName = fileName & "_" & Date.Now.ToString("yyyyMMddHHmmss") & extension
         ' History is read from the fixed Bingo.log file, not from the timestamped logs this class
         ' writes. A line that is not a number makes CInt throw.
-        Dim filePath As String = My.Application.Info.DirectoryPath & "\" & fileName & ex
+        Dim filePath As String = My.Application.Info.DirectoryPath & "\" & fileName & extension
 
         If File.Exists(filePath) Then
             Using sr As New StreamReader(filePath, System.Text.Encoding.GetEncoding("Shift_JIS"))
