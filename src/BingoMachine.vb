@@ -188,7 +188,7 @@ Public Class clsNumberObject
     Private bingoString As String
     Private numberString As String
     Private thinColor As Color
-    Private color2 As Color
+    Private objectColor As Color
     Private alpha As Integer
     Private _enabled As Boolean
     Private stringColor As SolidBrush
@@ -221,7 +221,7 @@ Public Class clsNumberObject
              Drawing2D.LinearGradientBrush(New Point(x, y), _
                      New Point(x + side, y + side), _
                      Color.FromArgb(alpha * 2.55, thinColor), _
-                     Color.FromArgb(alpha * 2.55, color2))
+                     Color.FromArgb(alpha * 2.55, objectColor))
         g.FillEllipse(gradationBrush, x, y, side, side)
         gradationBrush.Dispose()
 
@@ -277,27 +277,27 @@ Public Class clsNumberObject
     Private Sub setObjectColor()
         If Not _enabled Then
 
-            color2 = Color.FromArgb(alpha, Color.FromArgb(&HE0, &HDA, &HE4))
-            thinColor = getThinColor(color2)
+            objectColor = Color.FromArgb(alpha, Color.FromArgb(&HE0, &HDA, &HE4))
+            thinColor = getThinColor(objectColor)
             Return
 
         End If
 
         Select Case bingoString
             Case "B"
-                color2 = Color.FromArgb(alpha, &HFF, &H0, &H99)
+                objectColor = Color.FromArgb(alpha, &HFF, &H0, &H99)
             Case "I"
-                color2 = Color.FromArgb(alpha, &HFF, &H33, &H19)
+                objectColor = Color.FromArgb(alpha, &HFF, &H33, &H19)
             Case "N"
-                color2 = Color.FromArgb(alpha, &HFF, &H99, &H0)
+                objectColor = Color.FromArgb(alpha, &HFF, &H99, &H0)
             Case "G"
-                color2 = Color.FromArgb(alpha, &H66, &HCC, &H0)
+                objectColor = Color.FromArgb(alpha, &H66, &HCC, &H0)
             Case "O"
-                color2 = Color.FromArgb(alpha, &H0, &HCC, &HFF)
+                objectColor = Color.FromArgb(alpha, &H0, &HCC, &HFF)
             Case Else
-                color2 = Color.FromArgb(alpha, Color.Black)
+                objectColor = Color.FromArgb(alpha, Color.Black)
         End Select
-        thinColor = getThinColor(color2)
+        thinColor = getThinColor(objectColor)
     End Sub
     '数値の色の設定
     Private Sub setStringColor()
@@ -315,13 +315,13 @@ Public Class clsNumberObject
         Dim red As Integer = (colorArgb And &HFF0000) >> 16
         Dim green As Integer = (colorArgb And &HFF00) >> 8
         Dim blue As Integer = (colorArgb And &HFF)
-        Dim colorCount As Integer = 150
+        Dim brightenAmount As Integer = 150
 
         ' Each channel is raised by 150 and capped at 255, e.g. (255, 0, 153) becomes (255, 150,
         ' 255). The alpha is dropped here and set again by the brush.
-        red = If((red + colorCount) > 255, 255, (red + colorCount))
-        green = If((green + colorCount) > 255, 255, (green + colorCount))
-        blue = If((blue + colorCount) > 255, 255, (blue + colorCount))
+        red = If((red + brightenAmount) > 255, 255, (red + brightenAmount))
+        green = If((green + brightenAmount) > 255, 255, (green + brightenAmount))
+        blue = If((blue + brightenAmount) > 255, 255, (blue + brightenAmount))
 
         Return Color.FromArgb(red, green, blue)
     End Function
