@@ -359,7 +359,7 @@ Public Class clsObjectParameter
     'ポジション間隔
     Dim interval As Integer
 
-    Const rowCount As Integer = 15
+    Const columnCount As Integer = 15
 
     Public Sub New(ByVal height As Integer, ByVal width As Integer)
         Me.formNewHeight = height
@@ -404,17 +404,17 @@ Public Class clsObjectParameter
     End Sub
 
     '指定された数値のボールのパラメータを計算する
-    Public Sub calcObjectNumberStringParameter(ByVal numberString As Integer)
+    Public Sub calcObjectNumberStringParameter(ByVal number As Integer)
 
         ' Reset to base values first so that offsets from an earlier call do not add up.
         init()
         ' 15 numbers per row, so row r holds 15r+1 to 15r+15, one bingo column per row. A multiple
         ' of 15 has remainder 0 and belongs to the end of the previous row: 15 goes to column 15,
         ' row 0, and 16 to column 1, row 1.
-        Dim px As Integer = numberString Mod rowCount
-        Dim py As Integer = numberString \ rowCount
+        Dim px As Integer = number Mod columnCount
+        Dim py As Integer = number \ columnCount
 
-        fixedPicturePosition.X += IIf(px = 0, interval * rowCount, px * interval)
+        fixedPicturePosition.X += IIf(px = 0, interval * columnCount, px * interval)
         fixedPicturePosition.Y += IIf(px = 0, (py - 1) * interval, py * interval)
 
         distanceCenterToFixed = Math.Sqrt((fixedPicturePosition.X - centerPicturePosition.X) ^ 2 + (fixedPicturePosition.Y - centerPicturePosition.Y) ^ 2)
@@ -430,13 +430,13 @@ Public Class clsObjectParameter
             Case "B"
                 fixedPicturePosition.Y += interval * 0
             Case "I"
-                fixedPicturePosition.Y += interval * (0 + 1)
+                fixedPicturePosition.Y += interval * 1
             Case "N"
-                fixedPicturePosition.Y += interval * (1 + 1)
+                fixedPicturePosition.Y += interval * 2
             Case "G"
-                fixedPicturePosition.Y += interval * (2 + 1)
+                fixedPicturePosition.Y += interval * 3
             Case "O"
-                fixedPicturePosition.Y += interval * (3 + 1)
+                fixedPicturePosition.Y += interval * 4
         End Select
         distanceCenterToFixed = Math.Sqrt((fixedPicturePosition.X - centerPicturePosition.X) ^ 2 + (fixedPicturePosition.Y - centerPicturePosition.Y) ^ 2)
     End Sub
