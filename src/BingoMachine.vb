@@ -83,7 +83,7 @@ Public Class clsFPS
         ideal = CInt(frame * CSng(1000 / FPS))
     End Sub
 
-    Public Function endFpsLimit(ByVal alphaAmount As Integer)
+    Public Function endFpsLimit(ByVal alphaAmount As Integer) As Integer
 
         ' Once the last frame is reached, return at once without sleeping or advancing the frame.
         If alphaAmount = maxFrame Then

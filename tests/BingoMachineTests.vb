@@ -119,14 +119,14 @@ Public Class drawRuleTests
     Public Sub fpsSkipsFramesWhenBehind()
         Dim fps As New clsFPS
         fps.startFpsLimit(100)
-        Assert.Equal(0, CInt(fps.endFpsLimit(0)))
+        Assert.Equal(0, fps.endFpsLimit(0))
         Threading.Thread.Sleep(200)
         fps.startFpsLimit(100)
-        Assert.InRange(CInt(fps.endFpsLimit(1)), 5, 98)
+        Assert.InRange(fps.endFpsLimit(1), 5, 98)
         '遅れていても最後のフレームは飛ばさない
         Threading.Thread.Sleep(200)
         fps.startFpsLimit(100)
-        Assert.Equal(99, CInt(fps.endFpsLimit(95)))
-        Assert.Equal(100, CInt(fps.endFpsLimit(100)))
+        Assert.Equal(99, fps.endFpsLimit(95))
+        Assert.Equal(100, fps.endFpsLimit(100))
     End Sub
 End Class
